@@ -1,7 +1,6 @@
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports System.Math
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Shared helpers only; no state is kept between calls.
