@@ -195,8 +195,7 @@ Public Class CTExcel
 	Public Shared Function CreateApplication(visible As Boolean, ByRef ex As Exception) As Excel.Application
 		System.Threading.Thread.Sleep(500)
 		Try
-			Dim excelType As Type = Type.GetTypeFromProgID("Excel.Application")
-			Dim app As Excel.Application = CType(Activator.CreateInstance(excelType), Excel.Application)
+			Dim app As Excel.Application = CreateObject("Excel.Application")
 			app.Visible() = visible
 			_app = app
 			Return app
