@@ -1,4 +1,5 @@
 Imports System.Xml.Linq
+Imports SolidWorks.Interop.swdocumentmgr
 
 ' CTDocManager against the Document Manager stand-in, whose documents are XML files written here.
 Public Class DocManagerTests
@@ -142,6 +143,21 @@ Public Class DocManagerTests
         IO.File.SetAttributes(file, FileAttributes.ReadOnly)
         Assert.False(dm.DeleteStorage(file, "Kept", errorMsg))
         Assert.Equal("Could not be accessed (error code swDmDocumentOpenErrorFileReadOnly).", errorMsg)
+    End Sub
+
+    <Fact>
+    Public Sub Serialization_RoundTripsThroughComStream()
+        Dim result As SwDmDocumentOpenError
+        Dim dmDoc = CType(New SwDMClassFactory().GetApplication("").GetDocument(Doc("o.sldprt"), 1, False, result), SwDMDocument19)
+        Dim writer As New CTSerialization.CTComStream(dmDoc.Get3rdPartyStorage("s", True), True, False)
+        Assert.True(CTSerialization.SerializeObject(writer, New List(Of String) From {"a", "b"}, Nothing))
+        dmDoc.Release3rdPartyStorage("s")
+        Dim reader As New CTSerialization.CTComStream(dmDoc.Get3rdPartyStorage("s", False), False, True)
+        reader.Seek(0, SeekOrigin.Begin)
+        Assert.Equal({"a", "b"}, CType(CTSerialization.DeserializeObject(reader, Nothing), List(Of String)))
+        Dim ex As Exception = Nothing
+        Assert.Null(CTSerialization.DeserializeObject(New MemoryStream(New Byte() {1, 2}), ex))
+        Assert.NotNull(ex)
     End Sub
 
 End Class
