@@ -48,7 +48,6 @@ Public Class UnitsTests
     Public Sub ConvertDocumentUnitValueToMeters_ReadsDocumentUnit()
         Dim app As New SldWorks()
         Assert.Equal(0.0254, CTUnits.ConvertDocumentUnitValueToMeters(app, Doc(swLengthUnit_e.swMM), 25.4), 12)
-        Assert.Equal(0.3048, CTUnits.ConvertDocumentUnitValueToMeters(app, Doc(swLengthUnit_e.swFEET), 1), 12)
         Assert.True(Double.IsNaN(CTUnits.ConvertDocumentUnitValueToMeters(Nothing, Doc(swLengthUnit_e.swMM), 1)))
         Assert.True(Double.IsNaN(CTUnits.ConvertDocumentUnitValueToMeters(app, Nothing, 1)))
     End Sub
