@@ -34,7 +34,7 @@ Public Class CTFormUtility
 
 
 	Public Shared Sub ListToRichTextBox(rtb As RichTextBox, stringList As List(Of String), append As Boolean)
-		If append Then
+		If Not append Then
 			rtb.Clear()
 		End If
 		For Each item As String In stringList
