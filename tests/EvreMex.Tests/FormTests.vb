@@ -24,13 +24,6 @@ Public Class FormTests
         f.Controls.OfType(Of Button)().First(Function(b) b.Text = text).PerformClick()
     End Sub
 
-    ' Picks Desktop > Personal in Mono's folder dialog tree, then clicks the button.
-    Private Shared Sub PickPersonal(f As Form, button As String)
-        Dim tree = f.Controls.OfType(Of TreeView)().First()
-        tree.SelectedNode = tree.Nodes(0).Nodes(0)
-        Click(f, button)
-    End Sub
-
     Private Shared Function Ctl(f As Form, name As String) As Control
         Return f.Controls.Find(name, True).Single()
     End Function
@@ -67,7 +60,9 @@ Public Class FormTests
         Using tb As New TextBox With {.Text = "/no/such/folder"}, dlg As New FolderBrowserDialog With {.SelectedPath = Path.GetTempPath()}
             Answer(Sub(f)
                        start = dlg.SelectedPath
-                       PickPersonal(f, "OK")
+                       Dim tree = f.Controls.OfType(Of TreeView)().First()
+                       tree.SelectedNode = tree.Nodes(0).Nodes(0) ' Desktop > Personal
+                       Click(f, "OK")
                    End Sub, Sub() CTFormUtility.CreateBrowseFolderDialog(tb, dlg))
             Assert.Equal(Path.GetTempPath(), start)
             Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), tb.Text)
@@ -77,9 +72,14 @@ Public Class FormTests
     <Fact>
     Public Sub BrowseFolder_StartsAtTextBoxFolder_CancelLeavesIt()
         Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
+        Dim start As String = Nothing
         Using tb As New TextBox With {.Text = dir}, dlg As New FolderBrowserDialog
-            Answer(Sub(f) PickPersonal(f, "Cancel"), Sub() CTFormUtility.CreateBrowseFolderDialog(tb, dlg))
-            Assert.Equal({dir, dir}, {dlg.SelectedPath, tb.Text})
+            Answer(Sub(f)
+                       start = dlg.SelectedPath
+                       dlg.SelectedPath = "/"
+                       Click(f, "Cancel")
+                   End Sub, Sub() CTFormUtility.CreateBrowseFolderDialog(tb, dlg))
+            Assert.Equal({dir, dir}, {start, tb.Text})
         End Using
     End Sub
 
