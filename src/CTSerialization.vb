@@ -68,7 +68,7 @@ Public Class CTSerialization
 
         Public Overrides ReadOnly Property Length As Long
             Get
-                Dim stat As ComTypes.STATSTG
+                Dim stat As ComTypes.STATSTG = Nothing
                 _stream.Stat(stat, 1)
                 Return stat.cbSize
             End Get
