@@ -126,7 +126,7 @@ Public Class CTDocManager
 
             propNames = dmConfig.GetCustomPropertyNames()
             If propNames Is Nothing OrElse Not propNames.Contains(custPropName, StringComparer.OrdinalIgnoreCase) Then
-                errorMsg = "Custom property " & custPropName & " does not exist at document level in this document: " & filePath
+                errorMsg = "Custom property " & custPropName & " does not exist in configuration " & configName & " in this document: " & filePath
                 CloseDoc(dmDoc)
                 Return False
             End If

@@ -738,7 +738,7 @@ Public Class CTDrawing
                     Dim swFeat As Feature = view.GetCorresponding(modelEntity)
                     If swFeat.Select2(append, -1) Then Return True Else Return False
 
-                Case GetType(SketchSegment)
+                Case GetType(SketchSegment), GetType(SketchLine)
                     Dim swSSeg As SketchSegment = modelEntity
                     If swSSeg.Select4(append, selectData) Then Return True Else Return False
 

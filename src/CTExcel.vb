@@ -3,8 +3,8 @@ Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Excel
 
 ''' <summary>
-''' Shared helpers that drive the Excel instance held in _app. Each read, and each write that saves,
-''' opens the workbook, works on one sheet and then quits Excel.
+''' Shared helpers that drive the Excel instance held in _app. Each read or write opens the workbook
+''' and works on one sheet; it then quits Excel when asked to (quit, saveAndQuit).
 ''' </summary>
 Public Class CTExcel
 
@@ -83,7 +83,7 @@ Public Class CTExcel
 			Next
 		Next
 
-		QuitExcel(_app, Nothing)
+		If quit Then QuitExcel(_app, Nothing)
 
 		'return the datatable
 		Return oTbl

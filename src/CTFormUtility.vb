@@ -75,10 +75,9 @@ Public Class CTFormUtility
 			If lviY.SubItems.Count > _columnNumber Then itemY = lviY.SubItems(_columnNumber).Text
 
 			If _sortOrder = SortOrder.Ascending Then
-				' Both values must qualify for a numeric or date compare. CInt rounds, so "2.4"
-				' and "2" tie, and numbers outside Integer range throw.
+				' Both values must qualify for a numeric or date compare.
 				If IsNumeric(itemX) And IsNumeric(itemY) Then
-					Return CInt(itemX).CompareTo(CInt(itemY))
+					Return CDbl(itemX).CompareTo(CDbl(itemY))
 				ElseIf IsDate(itemX) And IsDate(itemY) Then
 					Return DateTime.Parse(itemX).CompareTo(DateTime.Parse(itemY))
 				Else
@@ -88,7 +87,7 @@ Public Class CTFormUtility
 			Else
 				' Descending swaps the operands instead of negating the result.
 				If IsNumeric(itemX) And IsNumeric(itemY) Then
-					Return CInt(itemY).CompareTo(CInt(itemX))
+					Return CDbl(itemY).CompareTo(CDbl(itemX))
 				ElseIf IsDate(itemX) And IsDate(itemY) Then
 					Return DateTime.Parse(itemY).CompareTo(DateTime.Parse(itemX))
 				Else

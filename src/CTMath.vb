@@ -32,9 +32,10 @@ Public Class CTMath
             Dim swMath = CType(app.GetMathUtility, MathUtility)
             Dim ptMath0 = CType(swMath.CreatePoint(Me.Coordinates), MathPoint)
             Dim ptMath1 = CType(ptMath0.MultiplyTransform(xform), MathPoint)
-            ' The ReadOnly property is replaced through its backing field with the transformed
-            ' point.
+            ' The ReadOnly properties are replaced through their backing fields with the
+            ' transformed point.
             Me._Coordinates = ptMath1.ArrayData
+            Me._X = Me._Coordinates(0) : Me._Y = Me._Coordinates(1) : Me._Z = Me._Coordinates(2)
         End Sub
 
         Sub Transform(app As SldWorks, comp As Component2)
@@ -43,6 +44,7 @@ Public Class CTMath
             Dim ptMath0 = CType(swMath.CreatePoint(Me.Coordinates), MathPoint)
             Dim ptMath1 = CType(ptMath0.MultiplyTransform(xform), MathPoint)
             Me._Coordinates = ptMath1.ArrayData
+            Me._X = Me._Coordinates(0) : Me._Y = Me._Coordinates(1) : Me._Z = Me._Coordinates(2)
         End Sub
 
         Sub Transform(app As SldWorks, view As View)
@@ -52,6 +54,7 @@ Public Class CTMath
             Dim ptMath0 = CType(swMath.CreatePoint(Me.Coordinates), MathPoint)
             Dim ptMath1 = CType(ptMath0.MultiplyTransform(xform), MathPoint)
             Me._Coordinates = ptMath1.ArrayData
+            Me._X = Me._Coordinates(0) : Me._Y = Me._Coordinates(1) : Me._Z = Me._Coordinates(2)
         End Sub
     End Class
 
@@ -84,6 +87,7 @@ Public Class CTMath
             Dim vecMath0 = CType(swMath.CreateVector(Me.Coordinates), MathVector)
             Dim vecMath1 = CType(vecMath0.MultiplyTransform(xform), MathVector)
             Me._Coordinates = vecMath1.ArrayData
+            Me._X = Me._Coordinates(0) : Me._Y = Me._Coordinates(1) : Me._Z = Me._Coordinates(2)
         End Sub
 
         Sub Transform(app As SldWorks, comp As Component2)
@@ -93,6 +97,7 @@ Public Class CTMath
             Dim vecMath0 = CType(swMath.CreateVector(Me.Coordinates), MathVector)
             Dim vecMath1 = CType(vecMath0.MultiplyTransform(xform), MathVector)
             Me._Coordinates = vecMath1.ArrayData
+            Me._X = Me._Coordinates(0) : Me._Y = Me._Coordinates(1) : Me._Z = Me._Coordinates(2)
         End Sub
 
         Sub Transform(app As SldWorks, view As View)
@@ -101,6 +106,7 @@ Public Class CTMath
             Dim vecMath0 = CType(swMath.CreateVector(Me.Coordinates), MathVector)
             Dim vecMath1 = CType(vecMath0.MultiplyTransform(xform), MathVector)
             Me._Coordinates = vecMath1.ArrayData
+            Me._X = Me._Coordinates(0) : Me._Y = Me._Coordinates(1) : Me._Z = Me._Coordinates(2)
         End Sub
     End Class
 
@@ -172,15 +178,15 @@ Public Class CTMath
             TempAngle = (firstVector.Dot(secondVector)) /
                         (firstVector.GetLength * secondVector.GetLength())
             'These two if statements fix error for 0 and 180 degree angles
-            If TempAngle = 1 Then
+            If TempAngle >= 1 Then
                 Return 0
-            ElseIf TempAngle = -1 Then
+            ElseIf TempAngle <= -1 Then
                 ' 4 * Atan(1) is Pi, the angle between opposite vectors.
                 Return 4 * Math.Atan(1)
             Else
                 ' This is arccos(TempAngle) written with Atan. For example, TempAngle = 0 gives
-                ' Atan(0) + Pi/2 = Pi/2. At exactly 1 or -1 the square root is zero and the
-                ' division breaks, so those two cases are returned first.
+                ' Atan(0) + Pi/2 = Pi/2. At 1 or -1, or past them by rounding, the square root is
+                ' zero or NaN, so those cases are returned first.
                 Return Math.Atan(TempAngle * -1 / Math.Sqrt(TempAngle * -1 * TempAngle + 1)) +
             2 * Math.Atan(1)
             End If
@@ -467,8 +473,9 @@ Public Class CTMath
         Try
             Dim pointCoords(2) As Double
             Dim arrayCoords(2) As Double
-            Dim refEnt As Entity = CType(plane, Entity)
-            Dim comp As Component2 = CType(refEnt.GetComponent, Component2)
+            ' Only an entity belongs to a component; a Surface is not an entity.
+            Dim refEnt As Entity = TryCast(plane, Entity)
+            Dim comp As Component2 = If(refEnt Is Nothing, Nothing, CType(refEnt.GetComponent, Component2))
 
             SwMth = CType(swApp.GetMathUtility, MathUtility)
             If plane.GetType Is GetType(Face2) Then

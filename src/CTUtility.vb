@@ -190,9 +190,8 @@ Public Class CTUtility
         Dim typeList As List(Of T) = [Enum].GetValues(GetType(T)).Cast(Of T)().ToList()
 
         For Each variable As T In typeList
-            ' Underlying values outside the Int16 range raise OverflowException. When several
-            ' names share a value, the first one listed is returned.
-            If Convert.ToInt16(variable) = value Then
+            ' When several names share a value, the first one listed is returned.
+            If Convert.ToInt32(variable) = value Then
                 Return variable.ToString
             End If
         Next

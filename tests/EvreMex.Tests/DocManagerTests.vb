@@ -79,6 +79,8 @@ Public Class DocManagerTests
         Assert.False(dm.GetCustomPropertyValue(file, "Colour", Nothing, value, errorMsg))
         Assert.Null(value)
         Assert.Equal("Custom property Colour does not exist at document level in this document: " & file, errorMsg)
+        Assert.False(dm.GetCustomPropertyValue(file, "Colour", "Long", value, errorMsg))
+        Assert.Equal("Custom property Colour does not exist in configuration Long in this document: " & file, errorMsg)
         Assert.False(dm.GetCustomPropertyNames(file, "default", names, errorMsg))
         Assert.Equal("Configuration default does not exist.", errorMsg)
         Assert.False(dm.SetCustomPropertyValue(file, "Big", "Finish", "Paint", errorMsg))

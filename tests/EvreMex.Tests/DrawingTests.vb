@@ -283,6 +283,9 @@ Public Class DrawingTests
         Assert.True(pick(pt, Nothing, True))
         Assert.Equal(New Object() {seg, pt}, {sel.GetSelectedObject6(1, -1), sel.GetSelectedObject6(2, -1)})
         Assert.Equal(0, part.SelectionManager.GetSelectedObjectCount2(-1))
+        Dim ln As New SketchLine With {.Model = part}
+        Assert.True(pick(ln, Nothing, False))
+        Assert.Same(ln, sel.GetSelectedObject6(1, -1))
         ' Through a component: its corresponding entity, or False when it has none.
         Dim comp As New Component2("Bracket-1"), partEdge As New Edge()
         comp.Corresponding(partEdge) = edge

@@ -46,6 +46,15 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
+    Public Sub GetWorksheetData_WithoutQuitLeavesTheWorkbookOpen()
+        Dim ex As Exception = Nothing
+        Dim wb = CTExcel.GetWorkbook(MakeBook("in.xlsx"), False, ex)
+        Assert.Equal("a,0,3|b,x,4", Text(CTExcel.GetWorksheetData(wb, "Sheet1", False, ex)))
+        Assert.Equal("a,0,3|b,x,4", Text(CTExcel.GetWorksheetData(wb, 1, True, ex)))
+        Assert.Null(ex)
+    End Sub
+
+    <Fact>
     Public Sub GetWorksheetData_MissingFileGivesNothingAndError()
         Dim ex As Exception = Nothing
         Assert.Null(CTExcel.GetWorksheetData(Path.Combine(_dir, "none.xlsx"), "Sheet1", True, ex))

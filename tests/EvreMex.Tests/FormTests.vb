@@ -132,7 +132,7 @@ Public Class FormTests
         Dim desc As New CTFormUtility.ListViewComparer(1, SortOrder.Descending)
         ' In each pair the first row sorts after the second in ascending order; the last lacks the column.
         For Each p In {({"r", "10"}, {"r", "9"}), ({"r", "10 Jan 2024"}, {"r", "9 Dec 2023"}),
-                       ({"r", "9a"}, {"r", "10"}), ({"r", "b"}, {"r", "a"}), ({"r", "a"}, {"r"})}
+                       ({"r", "10.4"}, {"r", "10.2"}), ({"r", "3000000000"}, {"r", "10"}), ({"r", "9a"}, {"r", "10"}), ({"r", "b"}, {"r", "a"}), ({"r", "a"}, {"r"})}
             Dim x As New ListViewItem(p.Item1), y As New ListViewItem(p.Item2)
             Assert.True(asc.Compare(x, y) > 0, p.Item1(1))
             Assert.True(desc.Compare(x, y) < 0, p.Item1(1))

@@ -75,6 +75,7 @@ Public Class GeometryTests
         v.Transform(app, New Component2 With {.Transform2 = Xf(False, 1, 1, 1)})
         Assert.Equal({0.0, 9, 5}, p.Coordinates)
         Assert.Equal({-1.0, -2, 3}, v.Coordinates)
+        Assert.Equal({0.0, 9, 5, -1, -2, 3}, {p.X, p.Y, p.Z, v.X, v.Y, v.Z})
         Assert.Throws(Of ArgumentException)(Function() New CTPoint({1.0, 2}))
         Assert.Throws(Of ArgumentException)(Function() New CTVector({1.0, 2, 3, 4}))
     End Sub
@@ -97,6 +98,10 @@ Public Class GeometryTests
         Assert.Equal(Math.PI, CTMath.GetAngleBetweenVectors(x, m.CreateVector({-1.0, 0, 0})), 12)
         Assert.Equal(Math.PI / 2, CTMath.GetAngleBetweenVectors(x, m.CreateVector({0.0, 3, 0})), 12)
         Assert.True(Double.IsNaN(CTMath.GetAngleBetweenVectors(x, m.CreateVector({0.0, 0, 0}))))
+        ' The cosine of (1, 1, 1) with itself rounds just past 1.
+        Dim d = m.CreateVector({1.0, 1, 1})
+        Assert.Equal(0.0, CTMath.GetAngleBetweenVectors(d, d))
+        Assert.Equal(Math.PI, CTMath.GetAngleBetweenVectors(d, m.CreateVector({-2.0, -2, -2})), 12)
         Assert.Equal(90.0, CTMath.ConverRadianToDegree(Math.PI / 2), 12)
     End Sub
 
@@ -137,6 +142,7 @@ Public Class GeometryTests
         Assert.Equal(0.05, Between(f1, f2), 12)
         Dim top As New Feature With {.TypeName = "RefPlane", .SpecificFeature = New RefPlane With {.Transform = Xf(True, 0, 0, 0.3)}}
         Assert.Equal(0.2, Between(f1, top), 12)
+        Assert.Equal(0.05, Between(f1, Surface.Plane({3, -1, 0.15}, {0, 0, -1})), 12)
         Dim tilted = NewFace(Surface.Plane({0, 0, 0}, {0, 1, 1}))
         Assert.True(Double.IsNaN(Between(f1, tilted)))
         Assert.True(Double.IsNaN(Between(f1, Nothing)))

@@ -98,6 +98,7 @@ Public Class UtilityTests
     <Fact>
     Public Sub Enum_NameByValueAndDescription()
         Assert.Equal({"Tuesday", "UNKNOWN"}, {ConvertEnumToString(Of DayOfWeek)(2), ConvertEnumToString(Of DayOfWeek)(9)})
+        Assert.Equal("swInsertDimensionsMarkedForDrawing", ConvertEnumToString(Of swInsertAnnotation_e)(32768))
         Assert.Equal({"Light red", Nothing, Nothing}, {GetEnumDescription(Shade.Pink), GetEnumDescription(Shade.Plain), GetEnumDescription(CType(3, Shade))})
     End Sub
 
