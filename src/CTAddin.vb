@@ -37,11 +37,13 @@ Public Class CTAddin
         ' come from the add-in only when it calls here directly.
         rk.SetValue("Description", CTUtility.GetAssemblyInfo(CTUtility.AssemblyInfo.Description, System.Reflection.Assembly.GetCallingAssembly))
         rk.SetValue("Title", CTUtility.GetAssemblyInfo(CTUtility.AssemblyInfo.ProductName, System.Reflection.Assembly.GetCallingAssembly))
+        rk.Close()
 
         ' This is written for the current user only; value 1 loads the add-in at startup.
         keyname = "Software\SolidWorks\AddInsStartup\{" + t.GUID.ToString + "}"
         rk = rkUser.CreateSubKey(keyname)
         rk.SetValue(Nothing, 1)
+        rk.Close()
     End Sub
 
     Public Shared Sub UnregisterAddinWithSolidWorks(t As Type)
@@ -182,6 +184,8 @@ Public Class CTAddin
                                 err = "Failed add menu item: " + i.MenuPath
                                 Return False
                             End If
+                        Else
+                            Return False
                         End If
                         menuAdded = True
                     End If
@@ -351,8 +355,9 @@ Public Class CTAddin
                 ' Tabs are built only when at least one item carries the Button bit.
                 If CommandGroups(i).CommandButtons.Exists(Function(myObj) CBool(myObj.Context And CTCommandItemContext.Button)) Then
                     For docType As swDocumentTypes_e = swDocumentTypes_e.swDocPART To swDocumentTypes_e.swDocDRAWING
-                        ' A tab and box are added for every document type; buttons go in only
-                        ' where the group's DocTypes match.
+                        ' A tab and box are added only for the document types in the group's
+                        ' DocTypes (CTDocTypes holds part, assembly and drawing at bits 1 to 3).
+                        If Not CBool(CommandGroups(i).DocTypes And (1 << docType)) Then Continue For
                         Dim cmdTab As CommandTab = swCmdMgr.AddCommandTab(docType, CommandGroups(i).Name)
                         Dim cmdTabBox As CommandTabBox = cmdTab.AddCommandTabBox()
 

@@ -51,14 +51,10 @@ Public Module CTConstants
     Public Const Filter_Csv As String = "CSV (*.csv)|*.csv"
     Public Const Filter_MaterialDb As String = "Material Database (*.sldmat)|*.sldmat"
     Public Const Filter_TemplateDrw As String = "Drawing Template (*.drwdot)|*.drwdot"
-    ''' <summary>
-    ''' With no As clause, the type is inferred as String from the literal, even under Option
-    ''' Strict.
-    ''' </summary>
-    Public Const Filter_VbaMacro = "VBA Macro (*.swp)|*.swp"
-    Public Const Filter_TemplateBom = "BOM Template (*.sldbomtbt)|*.sldbomtbt"
+    Public Const Filter_VbaMacro As String = "VBA Macro (*.swp)|*.swp"
+    Public Const Filter_TemplateBom As String = "BOM Template (*.sldbomtbt)|*.sldbomtbt"
     Public Const Filter_ExcelWorkbook As String = "Excel Spreadsheet (*.xls;*.xlsx;*.xlsm)|*.xls;*.xlsx;*.xlsm"
-    Public Const Filter_TextFile = "Text files (*.txt)|*.txt"
+    Public Const Filter_TextFile As String = "Text files (*.txt)|*.txt"
     Public Const Filter_EDrawing As String = "eDrawing (*.eprt;*.easm;*.edrw)|*.eprt;*.easm;*.edrw"
     Public Const Filter_SwPart As String = "Part (*.sldprt)|*.sldprt"
     Public Const Filter_SwAssy As String = "Assembly (*.sldasm)|*.sldasm"

@@ -166,6 +166,7 @@ Public Class CTDocManager
             dmConfig.DeleteCustomProperty(custPropName)
             If Not dmConfig.AddCustomProperty(custPropName, SwDmCustomInfoType.swDmCustomInfoText, custPropVal) Then
                 errorMsg = "Failed to add / set custom property " & custPropName & " in configuration " & configName & " in this document: " & filePath
+                CloseDoc(dmDoc)
                 Return False
             End If
         End If
@@ -187,11 +188,11 @@ Public Class CTDocManager
 
         If configName Is Nothing Then
             ' Returns False without saving when the property does not exist.
-            If Not dmDoc.DeleteCustomProperty(custPropName) Then Return False
+            If Not dmDoc.DeleteCustomProperty(custPropName) Then CloseDoc(dmDoc) : Return False
         Else
             Dim dmConfig As SwDMConfiguration14 = GetConfiguration(dmDoc, configName, errorMsg)
-            If dmConfig Is Nothing Then Return False
-            If Not dmConfig.DeleteCustomProperty(custPropName) Then Return False
+            If dmConfig Is Nothing Then CloseDoc(dmDoc) : Return False
+            If Not dmConfig.DeleteCustomProperty(custPropName) Then CloseDoc(dmDoc) : Return False
         End If
 
         If SaveDoc(dmDoc, errorMsg) Then
@@ -223,14 +224,14 @@ Public Class CTDocManager
 
     ''' <summary>
     ''' Opens every path with the same read-only flag. It returns Nothing at the first path that
-    ''' cannot be opened, and errorMsg then describes that path. Documents in the returned array
-    ''' stay open for the caller to close.
+    ''' cannot be opened, and errorMsg then describes that path; the documents already opened are
+    ''' closed. Documents in the returned array stay open for the caller to close.
     ''' </summary>
     Public Function GetDocuments(docPaths() As String, ByRef errorMsg As String, Optional openFilesReadOnly As Boolean = False) As SwDMDocument19()
         Dim docs As New List(Of SwDMDocument19)
         For Each docPath As String In docPaths
             Dim dmdoc As SwDMDocument19 = GetDoc(docPath, openFilesReadOnly, errorMsg)
-            If dmdoc Is Nothing Then Return Nothing
+            If dmdoc Is Nothing Then docs.ForEach(AddressOf CloseDoc) : Return Nothing
             docs.Add(dmdoc)
         Next
         Return docs.ToArray
@@ -306,10 +307,11 @@ Public Class CTDocManager
             Dim dmDoc As SwDMDocument20 = CType(GetDoc(filePath, False, errorMsg), SwDMDocument20)
             If dmDoc Is Nothing Then Return False
             ' Delete3rdPartyStorage is only on SwDMDocument20, hence the cast. The document is
-            ' saved whether or not the delete found the storage. The delete result is returned
-            ' only if that save succeeds.
+            ' saved whether or not the delete found the storage, then closed. The delete result
+            ' is returned only if that save succeeds.
             Dim returnValue As Boolean = dmDoc.Delete3rdPartyStorage(storageName)
-            If Not SaveDoc(CType(dmDoc, SwDMDocument19), errorMsg) Then Return False
+            If Not SaveDoc(CType(dmDoc, SwDMDocument19), errorMsg) Then CloseDoc(dmDoc) : Return False
+            CloseDoc(dmDoc)
             Return returnValue
         Catch ex As Exception
             errorMsg = ex.Message

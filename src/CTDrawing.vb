@@ -10,7 +10,7 @@ Public Class CTDrawing
     ''' <summary>
     ''' The same index is read and written, so the edit applies to the format that was read.
     ''' </summary>
-    Const NoteTextFormatIndex As Integer = 1
+    Const NoteTextFormatIndex As Integer = 0
     ''' <summary>
     ''' Compared against sketch point coordinate differences, so it is in the same units as those
     ''' points.
@@ -186,6 +186,8 @@ Public Class CTDrawing
 
         ' get notes
         Dim objNotes() As Object = sourceView.GetNotes
+        ' A view or sheet with no notes gives Nothing.
+        If objNotes Is Nothing Then Return notes
         For Each objNote As Note In objNotes
             notes.Add(objNote)
         Next
@@ -307,7 +309,7 @@ Public Class CTDrawing
     Public Shared Function GetNotePositionRelativeToSheetMargin(note As Note) As NoteSheetMarginPosition
 
         ' verify inputs
-        If note Is Nothing Then Return -1
+        If note Is Nothing Then Return NoteSheetMarginPosition.Invalid
 
         ' initialise variables
         Dim ownerSheet As Sheet
@@ -728,21 +730,22 @@ Public Class CTDrawing
                 If modelEntity Is Nothing Then Return False
             End If
 
-            Select Case modelEntity.GetType
-                Case GetType(Edge), GetType(Face2), GetType(Vertex) ' face,edge,vertex
+            ' TypeOf also matches the runtime wrapper classes the host hands out.
+            Select Case True
+                Case TypeOf modelEntity Is Edge, TypeOf modelEntity Is Face2, TypeOf modelEntity Is Vertex ' face,edge,vertex
                     If view.SelectEntity(modelEntity, append) Then Return True Else Return False
 
-                Case GetType(Sketch), GetType(Feature)
+                Case TypeOf modelEntity Is Sketch, TypeOf modelEntity Is Feature
                     ' Sketches and features are selected through the view's corresponding object,
                     ' not the model object itself.
                     Dim swFeat As Feature = view.GetCorresponding(modelEntity)
                     If swFeat.Select2(append, -1) Then Return True Else Return False
 
-                Case GetType(SketchSegment), GetType(SketchLine)
+                Case TypeOf modelEntity Is SketchSegment
                     Dim swSSeg As SketchSegment = modelEntity
                     If swSSeg.Select4(append, selectData) Then Return True Else Return False
 
-                Case GetType(SketchPoint)
+                Case TypeOf modelEntity Is SketchPoint
                     Dim swSPoint As SketchPoint = modelEntity
                     If swSPoint.Select4(append, selectData) Then Return True Else Return False
 

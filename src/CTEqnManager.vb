@@ -133,8 +133,9 @@ Public Class CTEqnManager
 	Private Function GetEquationIndex(name As String) As Integer
 		For i = 0 To eqnMgr.GetCount - 1
 			Dim eq = CreateEquation(eqnMgr(i))
-			' Names compare case-insensitively; -1 means no equation matched.
-			If eq.Name.ToUpper = name.ToUpper Then Return i
+			' Names compare case-insensitively; text that is no equation is skipped; -1 means no
+			' equation matched.
+			If eq IsNot Nothing AndAlso eq.Name.ToUpper = name.ToUpper Then Return i
 		Next
 
 		Return -1

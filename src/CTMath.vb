@@ -403,7 +403,8 @@ Public Class CTMath
             Dim dblCoords(2) As Double
 
             Dim SwMth As MathUtility
-            If point.GetType Is GetType(SketchPoint) Then
+            ' TypeOf also matches the runtime wrapper classes the host hands out.
+            If TypeOf point Is SketchPoint Then
                 Dim sktPoint = CType(point, SketchPoint)
                 Dim refType As Integer = -1
                 Sktch = sktPoint.GetSketch
@@ -412,7 +413,7 @@ Public Class CTMath
                 dblCoords(1) = sktPoint.Y
                 dblCoords(2) = sktPoint.Z
 
-            ElseIf point.GetType Is GetType(Vertex) Then
+            ElseIf TypeOf point Is Vertex Then
                 Dim vrtx = CType(point, Vertex)
                 ent = point
                 dblCoords = vrtx.GetPoint
@@ -478,7 +479,7 @@ Public Class CTMath
             Dim comp As Component2 = If(refEnt Is Nothing, Nothing, CType(refEnt.GetComponent, Component2))
 
             SwMth = CType(swApp.GetMathUtility, MathUtility)
-            If plane.GetType Is GetType(Face2) Then
+            If TypeOf plane Is Face2 Then
                 Dim refFace As Face2 = CType(plane, Face2)
                 Dim refSurf As Surface = CType(refFace.GetSurface, Surface)
                 ' A face that is not planar has no plane parameters, so Nothing is returned.
@@ -495,7 +496,7 @@ Public Class CTMath
                 pointCoords(2) = CType(refSurf.PlaneParams, Double())(5)
                 pointOnPlane = CType(SwMth.CreatePoint(pointCoords), MathPoint)
 
-            ElseIf plane.GetType Is GetType(Surface) Then
+            ElseIf TypeOf plane Is Surface Then
                 Dim refSurf As Surface = CType(plane, Surface)
                 If Not refSurf.IsPlane Then Return Nothing
                 arrayCoords(0) = CType(refSurf.PlaneParams, Double())(0)
@@ -508,7 +509,7 @@ Public Class CTMath
                 pointCoords(2) = CType(refSurf.PlaneParams, Double())(5)
                 pointOnPlane = CType(SwMth.CreatePoint(pointCoords), MathPoint)
 
-            ElseIf plane.GetType Is GetType(Feature) Then
+            ElseIf TypeOf plane Is Feature Then
                 Dim feat As Feature = CType(plane, Feature)
                 If feat.GetTypeName <> "RefPlane" Then Return Nothing
                 Dim refPlane As RefPlane = feat.GetSpecificFeature2

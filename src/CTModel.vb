@@ -168,9 +168,9 @@ Public Class CTModel
             Dim fileName As String = Path.GetFileName(filePath)
             Dim dirName As String = Path.GetDirectoryName(filePath)
             ' A Nothing path gives Nothing from GetFileName, which also equals String.Empty here,
-            ' so it is reported as InvalidFilePath.
+            ' so it is reported as InvalidFilePath, as is a folder that does not exist.
             If fileName = String.Empty OrElse dirName = String.Empty _
-               OrElse (Not CTFileSystem.IsValidFileName(fileName)) Then
+               OrElse (Not CTFileSystem.IsValidFileName(fileName)) OrElse Not Directory.Exists(dirName) Then
                 result = SaveModelResult.InvalidFilePath
                 Return False
             End If
@@ -228,7 +228,9 @@ Public Class CTModel
 
     Private Shared Function IsDirectoryWritable(ByVal dirPath As String) As Boolean
         Try
-            Dim DirAC As DirectorySecurity = Directory.GetAccessControl(dirPath)
+            ' Write access is proven by creating a file in the folder, deleted again on close.
+            Using probe As FileStream = File.Create(Path.Combine(dirPath, Path.GetRandomFileName()), 1, FileOptions.DeleteOnClose)
+            End Using
             Return True
         Catch ex As UnauthorizedAccessException
             Return False

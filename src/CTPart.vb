@@ -80,6 +80,7 @@ Public Class CTPart
     '   it if found. Again, it searches only the first body folder.
     Public Shared Function GetBodysCutListFeature(model As ModelDoc2, bodyName As String) As Feature
         Dim swBodyFolderFeature As Feature = GetBodyFolderFeature(model, BodyFolderType.Solid)
+        If swBodyFolderFeature Is Nothing Then Return Nothing
         Dim swSubFeature As Feature = swBodyFolderFeature.GetFirstSubFeature()
 
         'While the subfeature is not null, iterate.

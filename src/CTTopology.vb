@@ -456,19 +456,18 @@ Public Class CTTopology
         Dim lstEdgesLength = lstEdges.OrderBy(Function(myObj As CTEdge) myObj.Length).ToList()
         lstEdgesLength.Reverse()
 
-        If geometry <> EdgeGeometry.Line Then
-            ' The For bound is evaluated only once, so this count check is what stops the loop
-            ' after removals shrink the list.
-            For i As Integer = 0 To lstEdgesLength.Count - 1
-                If i >= lstEdgesLength.Count Then Exit For
-                If lstEdgesLength(i).Geometry <> geometry Then
-                    lstEdgesLength.RemoveAt(i)
-                    ' Stepping back re-examines the item that moved into slot i after RemoveAt.
-                    ' Without it that item would be skipped.
-                    i -= 1
-                End If
-            Next i
-        End If
+        ' Only edges of the queried geometry are kept, Line included.
+        ' The For bound is evaluated only once, so this count check is what stops the loop
+        ' after removals shrink the list.
+        For i As Integer = 0 To lstEdgesLength.Count - 1
+            If i >= lstEdgesLength.Count Then Exit For
+            If lstEdgesLength(i).Geometry <> geometry Then
+                lstEdgesLength.RemoveAt(i)
+                ' Stepping back re-examines the item that moved into slot i after RemoveAt.
+                ' Without it that item would be skipped.
+                i -= 1
+            End If
+        Next i
 
         Return lstEdgesLength
     End Function
@@ -492,21 +491,21 @@ Public Class CTTopology
 
         ' The Loop2 array is passed where Object() is expected, which array covariance allows.
         Dim lstLoops = GetLoops(lstTempLoops.ToArray())
+        ' A face without loops gives Nothing, as GetLoops does.
+        If lstLoops Is Nothing Then Return Nothing
         ' Stable ascending sort followed by Reverse, as for edges: the longest loop comes first.
         Dim lstLoopsLength = lstLoops.OrderBy(Function(myObj As CTLoop) myObj.Length).ToList()
         lstLoopsLength.Reverse()
 
-        If geometry <> LoopGeometry.Outer Then
-            ' Same removal pattern as for edges. The count check and the step back keep the index
-            ' valid after each RemoveAt.
-            For i As Integer = 0 To lstLoopsLength.Count - 1
-                If i >= lstLoopsLength.Count Then Exit For
-                If lstLoopsLength(i).Geometry <> geometry Then
-                    lstLoopsLength.RemoveAt(i)
-                    i -= 1
-                End If
-            Next i
-        End If
+        ' Same removal pattern as for edges. The count check and the step back keep the index
+        ' valid after each RemoveAt.
+        For i As Integer = 0 To lstLoopsLength.Count - 1
+            If i >= lstLoopsLength.Count Then Exit For
+            If lstLoopsLength(i).Geometry <> geometry Then
+                lstLoopsLength.RemoveAt(i)
+                i -= 1
+            End If
+        Next i
 
         Return lstLoopsLength
     End Function
@@ -533,16 +532,14 @@ Public Class CTTopology
 
         ' Filtering by geometry needs FaceInfo.Geometry in info. Otherwise every face reads as
         ' Plane.
-        If geometry <> FaceGeometry.Plane Then
-            For i As Integer = 0 To lstFacesArea.Count - 1
-                If i >= lstFacesArea.Count Then Exit For
-                If lstFacesArea(i).Geometry <> geometry Then
-                    ' The count check and the step back keep the index valid as faces are removed.
-                    lstFacesArea.RemoveAt(i)
-                    i -= 1
-                End If
-            Next i
-        End If
+        For i As Integer = 0 To lstFacesArea.Count - 1
+            If i >= lstFacesArea.Count Then Exit For
+            If lstFacesArea(i).Geometry <> geometry Then
+                ' The count check and the step back keep the index valid as faces are removed.
+                lstFacesArea.RemoveAt(i)
+                i -= 1
+            End If
+        Next i
 
         Return lstFacesArea
     End Function

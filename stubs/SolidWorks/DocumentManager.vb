@@ -21,7 +21,8 @@ Namespace SolidWorks.Interop.swdocumentmgr
             Throw New COMException("Invalid Document Manager license key.", -2147221230)
         End Function
 
-        ' A file read-only on disk asked for read-write is opened read-only, with swDmDocumentOpenErrorFileReadOnly.
+        ' A file read-only on disk, or held by a document still open for writing, asked for read-write is opened
+        ' read-only, with swDmDocumentOpenErrorFileReadOnly. A document open for writing holds its file until CloseDoc.
         Public Function GetDocument(FullPathName As String, docType As Integer, allowReadOnly As Boolean, ByRef result As SwDmDocumentOpenError) As SwDMDocument18
             If Not File.Exists(FullPathName) Then
                 result = SwDmDocumentOpenError.swDmDocumentOpenErrorFileNotFound
@@ -41,8 +42,16 @@ Namespace SolidWorks.Interop.swdocumentmgr
                 Return Nothing
             End If
             Dim diskReadOnly As Boolean = (File.GetAttributes(FullPathName) And FileAttributes.ReadOnly) <> 0
+            Dim held As FileStream = Nothing
+            If Not (allowReadOnly OrElse diskReadOnly) Then
+                Try
+                    held = New FileStream(FullPathName, FileMode.Open, FileAccess.ReadWrite, FileShare.Read)
+                Catch ex As IOException
+                    diskReadOnly = True
+                End Try
+            End If
             result = If(diskReadOnly AndAlso Not allowReadOnly, SwDmDocumentOpenError.swDmDocumentOpenErrorFileReadOnly, SwDmDocumentOpenError.swDmDocumentOpenErrorNone)
-            Return New SwDMDocument20 With {.FullName = FullPathName, .Root = root, .IsReadOnly = allowReadOnly OrElse diskReadOnly}
+            Return New SwDMDocument20 With {.FullName = FullPathName, .Root = root, .IsReadOnly = allowReadOnly OrElse diskReadOnly, .Held = held}
         End Function
     End Class
 
@@ -50,6 +59,7 @@ Namespace SolidWorks.Interop.swdocumentmgr
         Public FullName As String
         Friend Root As XElement
         Friend IsReadOnly As Boolean
+        Friend Held As FileStream
 
         Public ReadOnly Property ConfigurationManager As SwDMConfigurationMgr
             Get
@@ -78,7 +88,9 @@ Namespace SolidWorks.Interop.swdocumentmgr
         Public Function Save() As SwDmDocumentSaveError
             If IsReadOnly Then Return SwDmDocumentSaveError.swDmDocumentSaveErrorReadOnly
             Try
-                Root.Save(FullName)
+                Held.SetLength(0)
+                Root.Save(Held)
+                Held.Flush()
             Catch ex As Exception
                 Return SwDmDocumentSaveError.swDmDocumentSaveErrorFail
             End Try
@@ -87,6 +99,7 @@ Namespace SolidWorks.Interop.swdocumentmgr
 
         ' Unsaved changes are dropped; a new GetDocument reads the file again.
         Public Sub CloseDoc()
+            If Held IsNot Nothing Then Held.Dispose()
             Root = Nothing
         End Sub
     End Class

@@ -110,7 +110,9 @@ Namespace SolidWorks.Interop.sldworks
             Return OrientationName
         End Function
 
+        ' Nothing when the view holds no notes.
         Public Function GetNotes() As Object
+            If Notes.Count = 0 Then Return Nothing
             Return Notes.Cast(Of Object)().ToArray()
         End Function
 

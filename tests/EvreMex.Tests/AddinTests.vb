@@ -133,11 +133,11 @@ Public Class AddinTests
                      g0.Items.Select(Function(i) (i.Name, i.ToolTip, i.ImageListIndex, i.Callback, i.MenuTBOption)))
         Assert.Equal({True, True, True, False, True}, {g0.HasToolbar, g0.HasMenu, g0.Activated, g1.HasMenu, g1.HasToolbar})
 
-        ' The old tab is gone; "Tools" has a tab for each type, with A's command only where the group shows.
-        Assert.Equal({(1, "Tools", 1), (2, "Tools", 0), (3, "Tools", 1)},
+        ' The old tab is gone; "Tools" has a tab with A's command for each type the group shows in.
+        Assert.Equal({(1, "Tools", 1), (3, "Tools", 1)},
                      cmdMgr.Tabs.Select(Function(t) (t.DocType, t.Name, t.Boxes.Single().CommandIDs.Count)))
-        Assert.Equal({g0(0)}, cmdMgr.Tabs(2).Boxes(0).CommandIDs)
-        Assert.Equal({2}, cmdMgr.Tabs(2).Boxes(0).TextTypes)
+        Assert.Equal({g0(0)}, cmdMgr.Tabs(1).Boxes(0).CommandIDs)
+        Assert.Equal({2}, cmdMgr.Tabs(1).Boxes(0).TextTypes)
 
         ' Two 16 pixel cells; the 32 by 16 image is scaled to 16 by 8 at its cell's top.
         Using bmp As New Bitmap(strip)

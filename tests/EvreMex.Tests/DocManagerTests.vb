@@ -34,6 +34,12 @@ Public Class DocManagerTests
         Return file
     End Function
 
+    ' A document left open for writing holds its file, so this open fails.
+    Private Shared Sub AssertClosed(file As String)
+        Using New FileStream(file, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub LicenceKey_IsAlwaysRefused()
         Assert.True(dm.Failed)
@@ -85,6 +91,9 @@ Public Class DocManagerTests
         Assert.Equal("Configuration default does not exist.", errorMsg)
         Assert.False(dm.SetCustomPropertyValue(file, "Big", "Finish", "Paint", errorMsg))
         Assert.Equal("Failed to get configuration Big in this document: " & file, errorMsg)
+        Assert.False(dm.DeleteCustomProperty(file, Nothing, "Colour", errorMsg))
+        Assert.False(dm.DeleteCustomProperty(file, "Big", "PartNo", errorMsg))
+        AssertClosed(file)
     End Sub
 
     <Fact>
@@ -113,6 +122,7 @@ Public Class DocManagerTests
         Assert.Equal({a, b}, docs.Select(Function(d) d.FullName).ToArray())
         Assert.Null(dm.GetDocuments({a, Path.Combine(dir, "missing.sldprt"), "x.txt"}, errorMsg))
         Assert.Equal("Could not be accessed (error code swDmDocumentOpenErrorFileNotFound).", errorMsg)
+        AssertClosed(a)
     End Sub
 
     <Fact>
@@ -137,6 +147,7 @@ Public Class DocManagerTests
         Assert.True(dm.DeleteStorage(file, "kept", errorMsg))
         Assert.False(dm.DeleteStorage(file, "Kept", errorMsg))
         Assert.Null(errorMsg)
+        AssertClosed(file)
     End Sub
 
     <Fact>

@@ -1,5 +1,10 @@
 Public Class DrawingTests
 
+    ' The host hands out entities as its own runtime classes.
+    Private Class WrappedEdge
+        Inherits Edge
+    End Class
+
     ' A drawing whose sheets hold views; each view knows the drawing.
     Private Shared Function AddSheet(draw As DrawingDoc, name As String) As Sheet
         Dim s As New Sheet(name)
@@ -48,6 +53,7 @@ Public Class DrawingTests
         AddNote(s2.SheetView, "Rev B")
         Dim v = AddView(draw, s2, "Drawing View2")
         AddNote(v, "rev c") : AddNote(v, "part no")
+        AddView(draw, s2, "Drawing View3")
 
         Assert.Equal({"rev c", "Rev B"}, Texts(CTDrawing.FindNotes(draw, "rev")))
     End Sub
@@ -292,6 +298,9 @@ Public Class DrawingTests
         Assert.True(pick(partEdge, comp, False))
         Assert.Same(edge, sel.GetSelectedObject6(1, -1))
         Assert.False(pick(New Edge(), comp, False))
+        Dim wrapped As New WrappedEdge()
+        v.VisibleEntities.Add(wrapped)
+        Assert.True(pick(wrapped, Nothing, False))
         ' Anything else, or a missing input.
         Assert.False(pick(New Body2(), Nothing, False))
         Assert.False(CTDrawing.SelectModelEntityInDrawingView(draw, Nothing, edge))

@@ -6,6 +6,15 @@ Public Class GeometryTests
 
     Private ReadOnly app As New SldWorks()
 
+    ' The host hands out entities as its own runtime classes.
+    Private Class WrappedFace
+        Inherits Face2
+    End Class
+
+    Private Class WrappedVertex
+        Inherits Vertex
+    End Class
+
     ' A translation, after a turn of 90 degrees about z (x to y, y to -x) when turn is set.
     Private Shared Function Xf(turn As Boolean, tx As Double, ty As Double, tz As Double) As MathTransform
         Dim r = If(turn, {0, 1, -1, 0}, {1, 0, 0, 1})
@@ -117,6 +126,7 @@ Public Class GeometryTests
         Dim ToPlane = Function(a As Object, b As Object) CTMath.GetPerpendicularDistanceBetweenPointInSpaceAndPlane(app, a, b)
         Dim face = NewFace(Surface.Plane({0, 0, 0.1}, {0, 0, 2}))
         Assert.Equal(0.3, ToPlane(face, New Vertex With {.Point = {5, 7, 0.4}}), 12)
+        Assert.Equal(0.3, ToPlane(New WrappedFace With {.Surface = face.Surface}, New WrappedVertex With {.Point = {5, 7, 0.4}}), 12)
         Dim inComp As New Vertex With {.Point = {0, 0, 0.4}, .Component = New Component2 With {.Transform2 = Xf(False, 0, 0, 0.5)}}
         Assert.Equal(0.8, ToPlane(face, inComp), 12)
         ' The RefPlane's transform turns z to x: the plane x = 0.2, moved by its component to x = 0.
@@ -160,14 +170,15 @@ Public Class GeometryTests
         Assert.Equal(9.688448220547675, el.Length, 8)
         Assert.Equal(EdgeGeometry.Ellipse, el.Geometry)
         Assert.Equal(-1.0, CTTopology.GetEdgeLength(New Edge()))
-        ' The bend's edges: two quarter arcs (pi / 2) come before the lines of length 1.
-        Dim edges = CTTopology.GetEdgesByLength(f(1))
-        Assert.Equal({1.570796, 1.570796, 1, 1}, edges.Select(Function(e) Math.Round(e.Length, 6)).ToArray())
-        Assert.Equal(2, CTTopology.GetEdgesByLength(f(1), EdgeGeometry.Arc).Count)
-        Assert.Equal(11, CTTopology.GetEdgesByLength(f(0).Body).Count)
+        ' The bend's edges: two quarter arcs (pi / 2) and two lines of length 1, lines by default.
+        Assert.Equal({1.0, 1}, CTTopology.GetEdgesByLength(f(1)).Select(Function(e) e.Length).ToArray())
+        Dim edges = CTTopology.GetEdgesByLength(f(1), EdgeGeometry.Arc)
+        Assert.Equal({1.570796, 1.570796}, edges.Select(Function(e) Math.Round(e.Length, 6)).ToArray())
+        Assert.Equal(8, CTTopology.GetEdgesByLength(f(0).Body).Count)
         Assert.Null(CTTopology.GetEdgesByLength("not topology"))
-        ' Loops of A: the outer square (4) and the hole (pi / 2).
-        Assert.Equal(4.0, CTTopology.GetLoopsByLength(f(0))(0).Length, 12)
+        ' Loops of A: the outer square (4) and the hole (pi / 2); a face without loops gives Nothing.
+        Assert.Equal(4.0, CTTopology.GetLoopsByLength(f(0)).Single().Length, 12)
+        Assert.Null(CTTopology.GetLoopsByLength(New Face2()))
         Assert.Equal(Math.PI / 2, CTTopology.GetLoopsByLength(f(0), LoopGeometry.Inner).Single().Length, 12)
         Assert.Null(CTTopology.GetLoopsByLength(Nothing))
         Assert.Null(CTTopology.GetVertices(Nothing))
@@ -179,11 +190,12 @@ Public Class GeometryTests
     <Fact>
     Public Sub FacesByArea_LargestFirstAndFiltered()
         Dim part As New PartDoc(), f = Bend(part), body = f(0).Body
-        ' B (pi / 2), then C (1), then A (1 less its hole of pi / 16).
-        Dim faces = CTTopology.GetFacesByArea(body, FaceInfo.Area Or FaceInfo.Geometry)
-        Assert.Equal({f(1), f(2), f(0)}, faces.Select(Function(x) CType(x.Pointer, Face2)).ToArray())
+        ' B (pi / 2), then C (1), then A (1 less its hole of pi / 16): without FaceInfo.Geometry every face
+        ' reads as a plane, so the default plane filter keeps them all and the cylinder filter none.
+        Dim Pointers = Function(faces As List(Of CTFace)) faces.Select(Function(x) CType(x.Pointer, Face2)).ToArray()
+        Assert.Equal({f(1), f(2), f(0)}, Pointers(CTTopology.GetFacesByArea(body, FaceInfo.Area)))
+        Assert.Equal({f(2), f(0)}, Pointers(CTTopology.GetFacesByArea(body, FaceInfo.Area Or FaceInfo.Geometry)))
         Assert.Same(f(1), CTTopology.GetFacesByArea(body, FaceInfo.All, FaceGeometry.Cylinder).Single().Pointer)
-        ' Without FaceInfo.Geometry every face reads as a plane, so the cylinder filter keeps none.
         Assert.Empty(CTTopology.GetFacesByArea(body, FaceInfo.Area, FaceGeometry.Cylinder))
         Assert.Null(CTTopology.GetFacesByArea(New Body2(), FaceInfo.All))
     End Sub
@@ -259,6 +271,7 @@ Public Class GeometryTests
         Assert.Same(cut1, CTPart.GetBodysCutListFeature(part, "Plate"))
         Assert.Same(cut2, CTPart.GetBodysCutListFeature(part, "Rib"))
         Assert.Null(CTPart.GetBodysCutListFeature(part, "rib"))
+        Assert.Null(CTPart.GetBodysCutListFeature(New PartDoc(), "Plate"))
         Assert.Equal(Of Object)({plate, rib}, CTPart.GetBodies(part, CTPart.BodyType.Solid, False))
         Assert.Equal(Of Object)({skin}, CTPart.GetBodies(part, CTPart.BodyType.Sheet, False))
         Assert.Equal(Of Object)({plate}, CTPart.GetBodies(part, CTPart.BodyType.Solid, False, True))

@@ -77,6 +77,8 @@ Public Class ModelTests
         Assert.True(eqns.SetEquation(Eqn("D1@Sketch1", "30")))
         eqns.Evaluate()
         Assert.Equal(60.0, part.EquationManager.Value(1))
+        ' An equation whose value holds a comparison is passed over by name lookups.
+        Assert.True(eqns.AddEquation(Eqn("Flag", "IIF(""Width"" = 10, 1, 0)"), False))
         Assert.False(eqns.SetEquation(Eqn("Depth", "1")))
         Assert.True(eqns.DeleteEquation("WIDTH"))
         Assert.False(eqns.DeleteEquation("Width"))
@@ -152,8 +154,10 @@ Public Class ModelTests
         Assert.Equal(CTModel.SaveModelResult.GenericError, result)
         Assert.False(CTModel.SaveModel(Nothing, file, Nothing, False, result))
         Assert.Equal(CTModel.SaveModelResult.NoModel, result)
-        ' Save as (never saved, or a new path): only the file name checks run here (design.md).
-        For Each target In {Nothing, "a.sldprt", dir & "/"}
+        ' Save as: to a writable folder, leaving no probe file; a missing folder is an invalid path.
+        Assert.True(CTModel.SaveModel(New PartDoc(), Path.Combine(dir, "b.sldprt"), Nothing, True, result))
+        Assert.Equal({"a.sldprt", "b.sldprt"}, Directory.GetFiles(dir).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n))
+        For Each target In {Nothing, "a.sldprt", dir & "/", Path.Combine(dir, "missing", "b.sldprt")}
             result = -1
             Assert.False(CTModel.SaveModel(New PartDoc(), target, Nothing, True, result))
             Assert.Equal(CTModel.SaveModelResult.InvalidFilePath, result)
