@@ -1,7 +1,6 @@
 Option Explicit On
 
 Imports System.IO
-Imports System.Security.AccessControl
 Imports System.Windows.Forms
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
