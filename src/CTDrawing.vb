@@ -319,10 +319,10 @@ Public Class CTDrawing
         ' Only view-owned and sheet-owned notes have a sheet to measure against; any other owner
         ' is Invalid.
         Select Case ann.OwnerType
-            Case swAnnotationOwner_e.swAnnotationOwnerIsView
+            Case swAnnotationOwner_e.swAnnotationOwner_DrawingView
                 Dim ownerView As View = ann.Owner
                 ownerSheet = ownerView.Sheet
-            Case swAnnotationOwner_e.swAnnotationOwnerIsSheet
+            Case swAnnotationOwner_e.swAnnotationOwner_DrawingSheet
                 ownerSheet = ann.Owner
             Case Else
                 Return NoteSheetMarginPosition.Invalid
@@ -496,7 +496,7 @@ Public Class CTDrawing
         '   but we are only interested in v1 at the moment
 
         ' GET VISIBLE ENTITIES ON SPECIFIED COMPONENTS
-        Dim ve() As Object = view.GetVisibleEntities2(comp, swViewEntityType_e.swViewEntityType_Body)
+        Dim ve() As Object = view.GetVisibleEntities2(comp, swViewEntityType_e.swViewEntityType_Face)
 
         ' VERIFY RESULT
         If ve Is Nothing Then Return Nothing

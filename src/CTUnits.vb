@@ -102,7 +102,7 @@ Public Class CTUnits
                 Return Double.NaN
             End If
 
-            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitType_e.swUnitsLinear)), UserUnit)
+            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             ' The unit object takes the document's length unit, so docValue is read in the model's
             ' units, not in the application default.
             userUnit.SpecificUnitType = model.LengthUnit
@@ -138,7 +138,7 @@ Public Class CTUnits
                 Return Double.NaN
             End If
 
-            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitType_e.swUnitsLinear)), UserUnit)
+            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             userUnit.SpecificUnitType = unit
             ' SignificantDigits keeps the value from GetUserUnit unless preference 48 reads 1, in
             ' which case preference 49 supplies it.
@@ -178,7 +178,7 @@ Public Class CTUnits
                 Return Nothing
             End If
 
-            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitType_e.swUnitsLinear)), UserUnit)
+            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             userUnit.SpecificUnitType = model.LengthUnit
             ' Preference 48 is read twice. A value of 1 sets significant digits, 2 switches to
             ' fraction rounding with FractionValue from preference 50, and any other value keeps
@@ -244,7 +244,7 @@ Public Class CTUnits
                 Return Nothing
             End If
 
-            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitType_e.swUnitsLinear)), UserUnit)
+            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             ' The unit is forced to feet-inches whatever the document's own length unit is.
             userUnit.SpecificUnitType = CInt(swLengthUnit_e.swFeetInches)
             userUnit.FractionBase = 2
@@ -276,7 +276,7 @@ Public Class CTUnits
                 Return Double.NaN
             End If
 
-            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitType_e.swUnitsLinear)), UserUnit)
+            Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             ' The input is read as feet-inches whatever the document's length unit is.
             userUnit.SpecificUnitType = CInt(swLengthUnit_e.swFeetInches)
 

@@ -7,8 +7,6 @@ Namespace SolidWorks.Interop.swconst
         swAnnotationOwner_DrawingTemplate = 2
         swAnnotationOwner_Part = 3
         swAnnotationOwner_Assembly = 4
-        swAnnotationOwnerIsView = 0 ' name used by src, not in the host; = swAnnotationOwner_DrawingView
-        swAnnotationOwnerIsSheet = 1 ' name used by src, not in the host; = swAnnotationOwner_DrawingSheet
     End Enum
 
     Public Enum swAnnotationType_e
@@ -190,9 +188,8 @@ Namespace SolidWorks.Interop.swconst
         swDetailingNoOptionSpecified = 0
     End Enum
 
-    ' Not in the host, which has swUserUnitsType_e (swLengthUnit = 0, swAngleUnit = 1); value not confirmed
-    Public Enum swUserUnitType_e
-        swUnitsLinear = 0
+    Public Enum swUserUnitsType_e
+        swLengthUnit = 0
     End Enum
 
     Public Enum swViewEntityType_e
@@ -200,7 +197,6 @@ Namespace SolidWorks.Interop.swconst
         swViewEntityType_Vertex = 2
         swViewEntityType_Face = 3
         swViewEntityType_SilhouetteEdge = 4
-        swViewEntityType_Body = 3 ' name used by src, not in the host; src reads the result as faces; value not confirmed
     End Enum
 
 End Namespace
