@@ -326,8 +326,7 @@ Public Class CTAddin
                 Dim cmdGroup As CommandGroup = swCmdMgr.CreateCommandGroup2(i, CommandGroups(i).Name, Nothing, Nothing, -1, True, errorCode)
                 CommandGroups(i).Id = i
 
-                ' 1 is the success code of swCreateCommandGroupErrors.
-                If errorCode <> 1 Then
+                If errorCode <> swCreateCommandGroupErrors.swCreateCommandGroup_Success Then
                     err = "Failed to create command group with error " + CTUtility.ConvertEnumToString(Of swCreateCommandGroupErrors)(errorCode)
                     Return False
                 End If

@@ -66,7 +66,7 @@ Public Class CTAssembly
     Public Shared Function RenameComponent(app As SolidWorks.Interop.sldworks.SldWorks, comp As SolidWorks.Interop.sldworks.Component2, newName As String) As Boolean
 
         'Options:
-        app.SetUserPreferenceToggle(18, False)
+        app.SetUserPreferenceToggle(SolidWorks.Interop.swconst.swUserPreferenceToggle_e.swExtRefUpdateCompNames, False)
 
         'Rename component:
         comp.Select(False)
@@ -76,7 +76,7 @@ Public Class CTAssembly
         comp.Name2 = newName
 
         'Clean up:
-        app.SetUserPreferenceToggle(18, True)
+        app.SetUserPreferenceToggle(SolidWorks.Interop.swconst.swUserPreferenceToggle_e.swExtRefUpdateCompNames, True)
 
         'Verify component was renamed:
         If GetComponentName(comp, True) = newName Then
@@ -268,8 +268,8 @@ Public Class CTAssembly
     ''' </returns>
     Public Shared Function ResolveAllLightweightComponents(assem As SolidWorks.Interop.sldworks.AssemblyDoc) As Boolean
 
-        ' Only a zero result counts as success. Any other value is reported as False.
-        If assem.ResolveAllLightWeightComponents(False) = 0 Then
+        ' Only swResolveOk counts as success. Any other value is reported as False.
+        If assem.ResolveAllLightWeightComponents(False) = SolidWorks.Interop.swconst.swComponentResolveStatus_e.swResolveOk Then
             Return True
         Else
             Return False

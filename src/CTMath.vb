@@ -181,14 +181,14 @@ Public Class CTMath
             If TempAngle >= 1 Then
                 Return 0
             ElseIf TempAngle <= -1 Then
-                ' 4 * Atan(1) is Pi, the angle between opposite vectors.
-                Return 4 * Math.Atan(1)
+                ' Pi is the angle between opposite vectors.
+                Return Math.PI
             Else
                 ' This is arccos(TempAngle) written with Atan. For example, TempAngle = 0 gives
                 ' Atan(0) + Pi/2 = Pi/2. At 1 or -1, or past them by rounding, the square root is
                 ' zero or NaN, so those cases are returned first.
                 Return Math.Atan(TempAngle * -1 / Math.Sqrt(TempAngle * -1 * TempAngle + 1)) +
-            2 * Math.Atan(1)
+            Math.PI / 2
             End If
 
         Catch ex As Exception

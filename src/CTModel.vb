@@ -305,10 +305,10 @@ Public Class CTModel
             Return False
         End If
         Dim statuses() As swPackAndGoSaveStatus_e = model.Extension.SavePackAndGo(pag)
-        ' Statuses are checked in order and the first non-zero one stops the loop. A status not
-        ' listed below leaves err at whatever it held on entry.
+        ' Statuses are checked in order and the first that is not Succeed stops the loop. A status
+        ' not listed below leaves err at whatever it held on entry.
         For Each status In statuses
-            If status <> 0 Then
+            If status <> swPackAndGoSaveStatus_e.swPackAndGoSaveStatus_Succeed Then
                 Select Case status
                     Case swPackAndGoSaveStatus_e.swPackAndGoSaveStatus_FileAlreadyExist
                         err = "File already exists."
@@ -354,7 +354,7 @@ Public Class CTModel
             If firstPersist Is Nothing OrElse secondPersist Is Nothing Then
                 Return False
             End If
-            If model.Extension.IsSamePersistentID(firstPersist, secondPersist) = 1 Then
+            If model.Extension.IsSamePersistentID(firstPersist, secondPersist) = swObjectEquality.swObjectSame Then
                 Return True
             Else
                 Return False

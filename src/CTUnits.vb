@@ -140,10 +140,10 @@ Public Class CTUnits
 
             Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             userUnit.SpecificUnitType = unit
-            ' SignificantDigits keeps the value from GetUserUnit unless preference 48 reads 1, in
-            ' which case preference 49 supplies it.
-            If model.Extension.GetUserPreferenceInteger(48, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified)) = 1 Then
-                userUnit.SignificantDigits = model.Extension.GetUserPreferenceInteger(49, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
+            ' SignificantDigits keeps the value from GetUserUnit unless the decimal display reads
+            ' swDECIMAL, in which case the decimal places preference supplies it.
+            If model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearDecimalDisplay), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified)) = swFractionDisplay_e.swDECIMAL Then
+                userUnit.SignificantDigits = model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearDecimalPlaces), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
             End If
 
             ' False requests text without the unit name, so the text can be parsed as a number.
@@ -180,15 +180,15 @@ Public Class CTUnits
 
             Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             userUnit.SpecificUnitType = model.LengthUnit
-            ' Preference 48 is read twice. A value of 1 sets significant digits, 2 switches to
-            ' fraction rounding with FractionValue from preference 50, and any other value keeps
-            ' the unit object's defaults.
-            If model.Extension.GetUserPreferenceInteger(48, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified)) = 1 Then
-                userUnit.SignificantDigits = model.Extension.GetUserPreferenceInteger(49, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
-            ElseIf model.Extension.GetUserPreferenceInteger(48, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified)) = 2 Then
+            ' The decimal display is read twice. swDECIMAL sets significant digits, swFRACTION
+            ' switches to fraction rounding with FractionValue from the fraction denominator, and
+            ' any other value keeps the unit object's defaults.
+            If model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearDecimalDisplay), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified)) = swFractionDisplay_e.swDECIMAL Then
+                userUnit.SignificantDigits = model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearDecimalPlaces), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
+            ElseIf model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearDecimalDisplay), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified)) = swFractionDisplay_e.swFRACTION Then
                 userUnit.RoundToFraction = True
-                userUnit.FractionBase = 2
-                userUnit.FractionValue = model.Extension.GetUserPreferenceInteger(50, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
+                userUnit.FractionBase = swFractionDisplay_e.swFRACTION
+                userUnit.FractionValue = model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearFractionDenominator), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
             End If
 
             ' Unlike the numeric version, feet-inch documents are handled here, because the text
@@ -247,11 +247,11 @@ Public Class CTUnits
             Dim userUnit = CType(swApp.GetUserUnit(CInt(swUserUnitsType_e.swLengthUnit)), UserUnit)
             ' The unit is forced to feet-inches whatever the document's own length unit is.
             userUnit.SpecificUnitType = CInt(swLengthUnit_e.swFeetInches)
-            userUnit.FractionBase = 2
+            userUnit.FractionBase = swFractionDisplay_e.swFRACTION
             userUnit.RoundToFraction = True
-            ' The document's fraction setting from preference 50 is read first, so fractionValue
-            ' can override it afterwards.
-            userUnit.FractionValue = model.Extension.GetUserPreferenceInteger(50, CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
+            ' The document's fraction denominator is read first, so fractionValue can override it
+            ' afterwards.
+            userUnit.FractionValue = model.Extension.GetUserPreferenceInteger(CInt(swUserPreferenceIntegerValue_e.swUnitsLinearFractionDenominator), CInt(swUserPreferenceOption_e.swDetailingNoOptionSpecified))
             ' Only positive values override it. 0 or -1 keep the document setting.
             If fractionValue > 0 Then
                 userUnit.FractionValue = fractionValue

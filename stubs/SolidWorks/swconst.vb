@@ -31,6 +31,10 @@ Namespace SolidWorks.Interop.swconst
         swCommandTabButton_TextHorizontal = 4
     End Enum
 
+    Public Enum swComponentResolveStatus_e
+        swResolveOk = 0
+    End Enum
+
     Public Enum swComponentSuppressionState_e
         swComponentSuppressed = 0
         swComponentLightweight = 1
@@ -123,6 +127,11 @@ Namespace SolidWorks.Interop.swconst
         swFileSaveWarning_XmlInvalid = 2048
     End Enum
 
+    Public Enum swFractionDisplay_e
+        swDECIMAL = 1
+        swFRACTION = 2
+    End Enum
+
     Public Enum swImportModelItemsSource_e
         swImportModelItemsFromEntireModel = 0
     End Enum
@@ -143,6 +152,10 @@ Namespace SolidWorks.Interop.swconst
         swMICRON = 8
         swMIL = 9
         swUIN = 10
+    End Enum
+
+    Public Enum swObjectEquality
+        swObjectSame = 1
     End Enum
 
     Public Enum swPackAndGoSaveStatus_e
@@ -184,8 +197,18 @@ Namespace SolidWorks.Interop.swconst
         swSuppressionChangeOk = 2
     End Enum
 
+    Public Enum swUserPreferenceIntegerValue_e
+        swUnitsLinearDecimalDisplay = 48
+        swUnitsLinearDecimalPlaces = 49
+        swUnitsLinearFractionDenominator = 50
+    End Enum
+
     Public Enum swUserPreferenceOption_e
         swDetailingNoOptionSpecified = 0
+    End Enum
+
+    Public Enum swUserPreferenceToggle_e
+        swExtRefUpdateCompNames = 18
     End Enum
 
     Public Enum swUserUnitsType_e
