@@ -140,9 +140,8 @@ Public Class CTAddin
 #Region "Public Methods"
 
         Public Sub New(menuItems As List(Of CTMenuItem), Optional name As String = Nothing)
-            ' The caller's list itself is kept, not a copy, and the new list above is discarded at
-            ' once. A Nothing list makes Create throw in its loop.
-            _MenuItems = New List(Of CTMenuItem)
+            ' The caller's list itself is kept, not a copy. A Nothing list makes Create throw in its
+            ' loop.
             _MenuItems = menuItems
 
             ' Comparing a String with Nothing by = also matches "", so an empty name falls back to
@@ -296,7 +295,6 @@ Public Class CTAddin
 #Region " Public Methods "
 
         Public Sub New(commandGroups As List(Of CTCommandGroup))
-            _CommandGroups = New List(Of CTCommandGroup)
             _CommandGroups = commandGroups
         End Sub
 
@@ -442,7 +440,6 @@ Public Class CTAddin
 #Region " Public Methods "
 
             Public Sub New(commandButtons As List(Of CTCommandItem), docTypes As CTDocTypes, Optional name As String = Nothing, Optional iconList As Object = Nothing)
-                _CommandButtons = New List(Of CTCommandItem)
                 Me.DocTypes = docTypes
                 _CommandButtons = commandButtons
 

@@ -310,7 +310,7 @@ Public Class CTDocManager
             ' saved whether or not the delete found the storage, then closed. The delete result
             ' is returned only if that save succeeds.
             Dim returnValue As Boolean = dmDoc.Delete3rdPartyStorage(storageName)
-            If Not SaveDoc(CType(dmDoc, SwDMDocument19), errorMsg) Then CloseDoc(dmDoc) : Return False
+            If Not SaveDoc(dmDoc, errorMsg) Then CloseDoc(dmDoc) : Return False
             CloseDoc(dmDoc)
             Return returnValue
         Catch ex As Exception
@@ -359,7 +359,6 @@ Public Class CTDocManager
         Dim Doctype As swDocumentTypes_e = CTFileSystem.GetSolidWorksDocType(filePath)
         ' -1 from GetSolidWorksDocType means the extension is not a SolidWorks document type.
         If Doctype = (-1) Then
-            CloseDoc(Nothing)
             errorMsg = "Not a SolidWorks file."
             Return Nothing
         End If

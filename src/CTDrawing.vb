@@ -621,7 +621,6 @@ Public Class CTDrawing
         Dim draw_views() As Object = draw_sheet.GetViews
         If draw_views IsNot Nothing Then
             For Each draw_view As View In draw_views
-                Dim viewname As String = draw_view.Name
                 ' Only the current sheet is searched, and the first matching view is returned.
                 If GetViewOrientation(app, draw_view) = orientation Then
                     Return draw_view

@@ -37,7 +37,7 @@ Public Class CTEqnManager
 			If AddEquation(eqn, solve) = False Then failedEqnList.Add(eqn)
 		Next
 
-		If failedEqnList.Count = Nothing Then Return True Else Return False
+		If failedEqnList.Count = 0 Then Return True Else Return False
 
 	End Function
 
@@ -50,8 +50,6 @@ Public Class CTEqnManager
 	End Function
 
 	Public Function DeleteAllEquations(ByRef failedEqnList As List(Of CTEquation)) As Boolean
-		Dim success = False
-
 		For i = 0 To eqnMgr.GetCount - 1
 			Dim item As String = eqnMgr(i)
 			If item = String.Empty Then Continue For
@@ -64,14 +62,12 @@ Public Class CTEqnManager
 			If DeleteEquation(eqn.Name) Then i -= 1 Else failedEqnList.Add(eqn)
 		Next
 
-		If failedEqnList.Count = Nothing Then Return True Else Return False
+		If failedEqnList.Count = 0 Then Return True Else Return False
 
 	End Function
 
 	Public Function DeleteAllEquationsExcept(eqnList As List(Of CTEquation), ByRef failedEqnList As List(Of CTEquation)) As Boolean
 		If eqnList Is Nothing Then Return False
-
-		Dim success = False
 
 		For i = 0 To eqnMgr.GetCount - 1
 			Dim item As String = eqnMgr(i)
@@ -89,7 +85,7 @@ Public Class CTEqnManager
 			If equal = False Then If DeleteEquation(eqn.Name) Then i -= 1 Else failedEqnList.Add(eqn)
 		Next
 
-		If failedEqnList.Count = Nothing Then Return True Else Return False
+		If failedEqnList.Count = 0 Then Return True Else Return False
 
 	End Function
 
@@ -146,8 +142,7 @@ Public Class CTEqnManager
 		' D1@Sketch1 and value 20. Text with no "=" or more than one gives Nothing.
 		Dim ary = eqnString.Replace("""", String.Empty).Split(New Char() {"="c})
 		If Not ary.Length = 2 Then Return Nothing
-		Dim eqn = New CTEquation(ary(0).Trim, ary(1).Trim)
-		Return eqn
+		Return New CTEquation(ary(0).Trim, ary(1).Trim)
 	End Function
 
 	Private Function CreateEquationString(eqn As CTEquation)

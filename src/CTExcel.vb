@@ -183,8 +183,7 @@ Public Class CTExcel
 		If app Is Nothing Then Return Nothing
 
 		Try
-			Dim wb = app.Workbooks.Open(path)
-			Return wb
+			Return app.Workbooks.Open(path)
 		Catch exc As Exception
 			ex = exc
 			Return Nothing
@@ -259,7 +258,7 @@ Public Class CTExcel
 	Public Shared Function IsRunning(killAll As Boolean) As Boolean
 		Dim processes = Process.GetProcessesByName(ProcessName_Excel)
 		' True when any EXCEL process exists. With killAll, every one of them is also killed.
-		If processes.Length = Nothing Then Return False
+		If processes.Length = 0 Then Return False
 		If killAll Then
 			For Each proc In processes : proc.Kill() : Next
 		End If

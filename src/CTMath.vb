@@ -132,8 +132,7 @@ Public Class CTMath
         For i = 0 To arr1.Length - 1
             ' Each arr1 element is the reference for its own percentage. The loop stops at the
             ' first element outside tolerance.
-            Dim be = CTMath.IsWithinTolerance(arr1(i), arr2(i), tolerancePct, decimals)
-            If Not be Then Return False
+            If Not IsWithinTolerance(arr1(i), arr2(i), tolerancePct, decimals) Then Return False
         Next
         Return True
 

@@ -84,11 +84,10 @@ Public Class CTUtility
                 If FileVer.CompanyName = String.Empty Then Return Default_CompanyName
                 Return FileVer.CompanyName
             Case AssemblyInfo.Description
-                Dim attributes() As Object = CType(assembly.GetCustomAttributes(Of AssemblyDescriptionAttribute)(), Object())
+                Dim descAttr As AssemblyDescriptionAttribute = assembly.GetCustomAttribute(Of AssemblyDescriptionAttribute)()
                 ' A present but empty description is returned as it is. Only a missing attribute
                 ' gives the default.
-                If attributes.Length = 0 Then Return Default_Description
-                Dim descAttr As AssemblyDescriptionAttribute = CType(attributes(0), AssemblyDescriptionAttribute)
+                If descAttr Is Nothing Then Return Default_Description
                 Return descAttr.Description
             Case AssemblyInfo.FileVersion
                 If FileVer.FileVersion = String.Empty Then Return Default_FileVersion
@@ -130,7 +129,7 @@ Public Class CTUtility
         ' call's write.
         If File.Exists(iconFile) Then File.Delete(iconFile)
 
-        For Each resourceName In [Assembly].GetCallingAssembly.GetManifestResourceNames
+        For Each resourceName In callingAssembly.GetManifestResourceNames
             ' This is a case-insensitive substring match. "icon.png" matches
             ' "Root.Resources.icon.png", but also "bigicon.png". The first match in manifest order
             ' wins.
