@@ -106,9 +106,9 @@ Public Class CTAddin
 
             ' The file name is fixed and sits next to the first image, so every call for icons in
             ' the same folder writes the same Icon.png.
-            directory = System.IO.Path.Combine(directory, "Icon.png")
-            bitmapSet.Save(directory)
-            filePaths(0) = directory
+            Dim iconFile As String = System.IO.Path.Combine(directory, "Icon.png")
+            bitmapSet.Save(iconFile)
+            filePaths(0) = iconFile
             Return filePaths
         Catch ex As Exception
             CTUtility.ShowMessage("Unhandled exception." + vbLf + vbLf + ex.Message + vbLf + vbLf + ex.StackTrace, MessageBoxIcon.Error)
@@ -165,22 +165,22 @@ Public Class CTAddin
 
             For docType As swDocumentTypes_e = swDocumentTypes_e.swDocNONE To swDocumentTypes_e.swDocDRAWING
                 Dim menuAdded As Boolean = False
-                For Each i In MenuItems
+                For Each menuItem In MenuItems
                     targetDocType = -1
                     ' Comparison binds tighter than And, so this reads DocTypes And Start And
                     ' (docType = swDocNONE). True converts to -1 with all bits set, so the result
                     ' is nonzero only when the flag is present and the loop is on that type.
-                    If CBool(i.DocTypes And CTDocTypes.Start And docType = swDocumentTypes_e.swDocNONE) Then targetDocType = swDocumentTypes_e.swDocNONE
-                    If CBool(i.DocTypes And CTDocTypes.Part And docType = swDocumentTypes_e.swDocPART) Then targetDocType = swDocumentTypes_e.swDocPART
-                    If CBool(i.DocTypes And CTDocTypes.Assembly And docType = swDocumentTypes_e.swDocASSEMBLY) Then targetDocType = swDocumentTypes_e.swDocASSEMBLY
-                    If CBool(i.DocTypes And CTDocTypes.Drawing And docType = swDocumentTypes_e.swDocDRAWING) Then targetDocType = swDocumentTypes_e.swDocDRAWING
+                    If CBool(menuItem.DocTypes And CTDocTypes.Start And docType = swDocumentTypes_e.swDocNONE) Then targetDocType = swDocumentTypes_e.swDocNONE
+                    If CBool(menuItem.DocTypes And CTDocTypes.Part And docType = swDocumentTypes_e.swDocPART) Then targetDocType = swDocumentTypes_e.swDocPART
+                    If CBool(menuItem.DocTypes And CTDocTypes.Assembly And docType = swDocumentTypes_e.swDocASSEMBLY) Then targetDocType = swDocumentTypes_e.swDocASSEMBLY
+                    If CBool(menuItem.DocTypes And CTDocTypes.Drawing And docType = swDocumentTypes_e.swDocDRAWING) Then targetDocType = swDocumentTypes_e.swDocDRAWING
 
                     If targetDocType <> -1 Then
                         ' The menu is added only before the first matching item of each document
                         ' type; menuAdded starts False again for every type.
                         If AddMenu(menuAdded, app, docType, Name, err) Then
-                            If app.AddMenuItem4(targetDocType, cookie, i.MenuPath, -1, i.CallbackMethodName, Nothing, Nothing, i.IconFilePath) = 0 Then
-                                err = "Failed add menu item: " + i.MenuPath
+                            If app.AddMenuItem4(targetDocType, cookie, menuItem.MenuPath, -1, menuItem.CallbackMethodName, Nothing, Nothing, menuItem.IconFilePath) = 0 Then
+                                err = "Failed add menu item: " + menuItem.MenuPath
                                 Return False
                             End If
                         Else
@@ -406,10 +406,10 @@ Public Class CTAddin
 
             ' Every group is tried even after a failure; err keeps only the name of the last
             ' flagged group.
-            For Each i In ctCmdMgr.CommandGroups
-                If swCmdMgr.RemoveCommandGroup2(i.Id, False) = 0 Then
+            For Each commandGroup In ctCmdMgr.CommandGroups
+                If swCmdMgr.RemoveCommandGroup2(commandGroup.Id, False) = 0 Then
                     commandGroupFound = True
-                    err = "Failed to remove command group " + i.Name
+                    err = "Failed to remove command group " + commandGroup.Name
                 End If
             Next
 

@@ -362,17 +362,17 @@ Public Class CTDocManager
             errorMsg = "Not a SolidWorks file."
             Return Nothing
         End If
-        Dim DocSpecs As SwDMDocument18
+        Dim dmDoc As SwDMDocument18
         Dim FileErrors As SwDmDocumentOpenError
-        DocSpecs = dmDocMgr.GetDocument(filePath, Doctype, openFileAsReadOnly, FileErrors)
+        dmDoc = dmDocMgr.GetDocument(filePath, Doctype, openFileAsReadOnly, FileErrors)
         ' Any open error other than None is a failure. The document returned alongside the
         ' error is closed before returning.
         If Not FileErrors = SwDmDocumentOpenError.swDmDocumentOpenErrorNone Then
-            CloseDoc(DocSpecs)
+            CloseDoc(dmDoc)
             errorMsg = "Could not be accessed (error code " & FileErrors.ToString() & ")."
             Return Nothing
         Else
-            Return DocSpecs
+            Return dmDoc
         End If
     End Function
 

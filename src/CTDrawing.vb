@@ -17,7 +17,7 @@ Public Class CTDrawing
     ''' </summary>
     Const LineOrientationTolerance As Double = 0.001
     Const MinSheetFormatSketchSegments As Integer = 4
-    Const MaxExtremePoints As Integer = 4
+    Const MaxExtremeLines As Integer = 4
 
     ''' <summary>
     ''' SheetOnly skips the drawing views, ViewsOnly skips the sheet's own view, and All takes both.
@@ -376,7 +376,7 @@ Public Class CTDrawing
         Dim extremeLines As New List(Of SketchSegment)
         ' Capacity doubles as the limit of four. It never grows, because Add is only called while
         ' Count is below it.
-        extremeLines.Capacity = MaxExtremePoints
+        extremeLines.Capacity = MaxExtremeLines
         ' Keeps the four longest lines, replacing the shortest in place. Holding 0.40, 0.30, 0.05
         ' and 0.28, a 0.29 line replaces the 0.05 at index 2. A later line of equal length to the
         ' shortest does not replace it.

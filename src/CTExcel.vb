@@ -65,14 +65,14 @@ Public Class CTExcel
 		If ws Is Nothing Then QuitExcel(_app, Nothing) : Return Nothing
 
 		'get the bottom-most row and right-most column of the used range
-		Dim row1 As Integer = ws.UsedRange().Row() + ws.UsedRange().Rows().Count - 1
-		Dim col1 As Integer = ws.UsedRange().Column() + ws.UsedRange().Columns().Count - 1
+		Dim lastRow As Integer = ws.UsedRange().Row() + ws.UsedRange().Rows().Count - 1
+		Dim lastColumn As Integer = ws.UsedRange().Column() + ws.UsedRange().Columns().Count - 1
 
 		'create output table
-		Dim oTbl As DataTable = CTUtility.CreateBlankDataTable(col1, row1)
+		Dim oTbl As DataTable = CTUtility.CreateBlankDataTable(lastColumn, lastRow)
 		'write values to datatable
-		For i As Integer = 0 To row1 - 1
-			For n As Integer = 0 To col1 - 1
+		For i As Integer = 0 To lastRow - 1
+			For n As Integer = 0 To lastColumn - 1
 
 				' Sheet cells start at 1 and table cells at 0.
 				Dim value = ws.Cells(i + 1, n + 1).value2

@@ -171,22 +171,22 @@ Public Class CTMath
                                                   secondVector As MathVector) As Double
 
         Try
-            Dim TempAngle As Double
+            Dim cosAngle As Double
             ' A zero-length vector makes this 0/0, which is NaN in Double arithmetic. NaN matches
             ' neither test below, so the result is NaN.
-            TempAngle = (firstVector.Dot(secondVector)) /
+            cosAngle = (firstVector.Dot(secondVector)) /
                         (firstVector.GetLength * secondVector.GetLength())
             'These two if statements fix error for 0 and 180 degree angles
-            If TempAngle >= 1 Then
+            If cosAngle >= 1 Then
                 Return 0
-            ElseIf TempAngle <= -1 Then
+            ElseIf cosAngle <= -1 Then
                 ' Pi is the angle between opposite vectors.
                 Return Math.PI
             Else
-                ' This is arccos(TempAngle) written with Atan. For example, TempAngle = 0 gives
+                ' This is arccos(cosAngle) written with Atan. For example, cosAngle = 0 gives
                 ' Atan(0) + Pi/2 = Pi/2. At 1 or -1, or past them by rounding, the square root is
                 ' zero or NaN, so those cases are returned first.
-                Return Math.Atan(TempAngle * -1 / Math.Sqrt(TempAngle * -1 * TempAngle + 1)) +
+                Return Math.Atan(cosAngle * -1 / Math.Sqrt(cosAngle * -1 * cosAngle + 1)) +
             Math.PI / 2
             End If
 
@@ -238,12 +238,12 @@ Public Class CTMath
             Dim pointToLine As MathVector = swMath.CreateVector(arrayCoords)
 
             Dim ang As Double = GetAngleBetweenVectors(line, pointToLine)
-            Dim hº As Double = GetDistanceBetweenTwoPoints(lineStartPoint, point)
+            Dim hypotenuse As Double = GetDistanceBetweenTwoPoints(lineStartPoint, point)
             ' Because sin is the same for an angle and its supplement, this is the distance to the
             ' whole line through both points. For example, start (0,0,0), end (10,0,0) and point
-            ' (3,4,0) give h = 5, cos = 30 / 50 = 0.6, sin = 0.8 and a distance of 4. A point
-            ' equal to the start gives NaN.
-            Return hº * Math.Sin(ang)
+            ' (3,4,0) give a hypotenuse of 5, cos = 30 / 50 = 0.6, sin = 0.8 and a distance of 4.
+            ' A point equal to the start gives NaN.
+            Return hypotenuse * Math.Sin(ang)
 
         Catch ex As Exception
             CTUtility.ShowMessage("Unhandled exception." & vbLf & vbLf &
@@ -394,20 +394,20 @@ Public Class CTMath
                                        point As Object) As Double()
 
         Dim ent As Entity = Nothing
-        Dim Sktch As Sketch = Nothing
+        Dim swSketch As Sketch = Nothing
         Dim Comp As Component2 = Nothing
         Dim PointMath As MathPoint = Nothing
 
         Try
             Dim dblCoords(2) As Double
 
-            Dim SwMth As MathUtility
+            Dim swMath As MathUtility
             ' TypeOf also matches the runtime wrapper classes the host hands out.
             If TypeOf point Is SketchPoint Then
                 Dim sktPoint = CType(point, SketchPoint)
                 Dim refType As Integer = -1
-                Sktch = sktPoint.GetSketch
-                ent = Sktch.GetReferenceEntity(refType)
+                swSketch = sktPoint.GetSketch
+                ent = swSketch.GetReferenceEntity(refType)
                 dblCoords(0) = sktPoint.X
                 dblCoords(1) = sktPoint.Y
                 dblCoords(2) = sktPoint.Z
@@ -423,14 +423,14 @@ Public Class CTMath
             End If
 
             'Transform coordinates
-            SwMth = CType(swApp.GetMathUtility, MathUtility)
-            PointMath = CType(SwMth.CreatePoint(dblCoords), MathPoint)
-            If Not Sktch Is Nothing Then
+            swMath = CType(swApp.GetMathUtility, MathUtility)
+            PointMath = CType(swMath.CreatePoint(dblCoords), MathPoint)
+            If Not swSketch Is Nothing Then
                 ' Sketch point coordinates are in sketch space. The inverse of
                 ' ModelToSketchTransform takes them to model space. This must happen before the
                 ' component transform, which expects model coordinates.
                 PointMath = CType(PointMath.MultiplyTransform _
-                                  (Sktch.ModelToSketchTransform.Inverse), MathPoint)
+                                  (swSketch.ModelToSketchTransform.Inverse), MathPoint)
             End If
 
             ' For a sketch point, ent is the sketch's reference entity. For a vertex, it is the
@@ -468,7 +468,7 @@ Public Class CTMath
         ' Layout: 0 to 2 hold the normal and 3 to 5 a point on the plane, both in assembly space
         ' when the entity belongs to a component.
         Dim retArr(0 To 5) As Double
-        Dim SwMth As MathUtility
+        Dim swMath As MathUtility
 
         Try
             Dim pointCoords(2) As Double
@@ -477,7 +477,7 @@ Public Class CTMath
             Dim refEnt As Entity = TryCast(plane, Entity)
             Dim comp As Component2 = If(refEnt Is Nothing, Nothing, CType(refEnt.GetComponent, Component2))
 
-            SwMth = CType(swApp.GetMathUtility, MathUtility)
+            swMath = CType(swApp.GetMathUtility, MathUtility)
             If TypeOf plane Is Face2 Then
                 Dim refFace As Face2 = CType(plane, Face2)
                 Dim refSurf As Surface = CType(refFace.GetSurface, Surface)
@@ -488,12 +488,12 @@ Public Class CTMath
                 arrayCoords(0) = CType(refSurf.PlaneParams, Double())(0)
                 arrayCoords(1) = CType(refSurf.PlaneParams, Double())(1)
                 arrayCoords(2) = CType(refSurf.PlaneParams, Double())(2)
-                normalVector = CType(SwMth.CreateVector(arrayCoords), MathVector)
+                normalVector = CType(swMath.CreateVector(arrayCoords), MathVector)
 
                 pointCoords(0) = CType(refSurf.PlaneParams, Double())(3)
                 pointCoords(1) = CType(refSurf.PlaneParams, Double())(4)
                 pointCoords(2) = CType(refSurf.PlaneParams, Double())(5)
-                pointOnPlane = CType(SwMth.CreatePoint(pointCoords), MathPoint)
+                pointOnPlane = CType(swMath.CreatePoint(pointCoords), MathPoint)
 
             ElseIf TypeOf plane Is Surface Then
                 Dim refSurf As Surface = CType(plane, Surface)
@@ -501,12 +501,12 @@ Public Class CTMath
                 arrayCoords(0) = CType(refSurf.PlaneParams, Double())(0)
                 arrayCoords(1) = CType(refSurf.PlaneParams, Double())(1)
                 arrayCoords(2) = CType(refSurf.PlaneParams, Double())(2)
-                normalVector = CType(SwMth.CreateVector(arrayCoords), MathVector)
+                normalVector = CType(swMath.CreateVector(arrayCoords), MathVector)
 
                 pointCoords(0) = CType(refSurf.PlaneParams, Double())(3)
                 pointCoords(1) = CType(refSurf.PlaneParams, Double())(4)
                 pointCoords(2) = CType(refSurf.PlaneParams, Double())(5)
-                pointOnPlane = CType(SwMth.CreatePoint(pointCoords), MathPoint)
+                pointOnPlane = CType(swMath.CreatePoint(pointCoords), MathPoint)
 
             ElseIf TypeOf plane Is Feature Then
                 Dim feat As Feature = CType(plane, Feature)
@@ -517,7 +517,7 @@ Public Class CTMath
                 arrayCoords(0) = 0
                 arrayCoords(1) = 0
                 arrayCoords(2) = 1
-                normalVector = CType(SwMth.CreateVector(arrayCoords), MathVector)
+                normalVector = CType(swMath.CreateVector(arrayCoords), MathVector)
                 normalVector = CType(normalVector.MultiplyTransform(refPlane.Transform),
                                      MathVector)
 
@@ -525,7 +525,7 @@ Public Class CTMath
                 pointCoords(0) = 0
                 pointCoords(1) = 0
                 pointCoords(2) = 0
-                pointOnPlane = CType(SwMth.CreatePoint(pointCoords), MathPoint)
+                pointOnPlane = CType(swMath.CreatePoint(pointCoords), MathPoint)
                 pointOnPlane = CType(pointOnPlane.MultiplyTransform(refPlane.Transform),
                                      MathPoint)
             Else

@@ -62,15 +62,15 @@ Public Class CTPart
     Public Shared Function GetBodyFolderFeature(model As ModelDoc2, type As BodyFolderType) As Feature
         If model Is Nothing Then Return Nothing
 
-        Dim FeatureManager As Feature = model.FirstFeature()
+        Dim swFeature As Feature = model.FirstFeature()
 
-        Do While Not FeatureManager Is Nothing
-            If type = BodyFolderType.Solid And FeatureManager.GetTypeName() = "SolidBodyFolder" Then
-                Return FeatureManager
-            ElseIf type = BodyFolderType.Surface And FeatureManager.GetTypeName() = "SurfaceBodyFolder" Then
-                Return FeatureManager
+        Do While Not swFeature Is Nothing
+            If type = BodyFolderType.Solid And swFeature.GetTypeName() = "SolidBodyFolder" Then
+                Return swFeature
+            ElseIf type = BodyFolderType.Surface And swFeature.GetTypeName() = "SurfaceBodyFolder" Then
+                Return swFeature
             End If
-            FeatureManager = FeatureManager.GetNextFeature()
+            swFeature = swFeature.GetNextFeature()
         Loop
 
         Return Nothing
