@@ -255,8 +255,6 @@ Public Class CTAssembly
 
         End Select
 
-        Return False
-
     End Function
 
     ''' <summary>

@@ -213,7 +213,6 @@ Public Class CTExcel
 			app.DisplayAlerts = True
 			app.Visible = True
 			app.Quit()
-			app = Nothing
 			' Kills every process named EXCEL, including ones this class did not start.
 			IsRunning(True)
 			Return True

@@ -1,6 +1,5 @@
 Option Explicit On
 
-Imports System.Runtime.CompilerServices
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 

@@ -25,7 +25,7 @@ Public Class CTUtility
 
 #End Region
 
-#Region "ENUMERATOR (Private)"
+#Region "CONSTANTS (Private)"
 
     Friend Const Default_CompanyName As String = "Unknown"
     Friend Const Default_Description As String = "Unknown"
