@@ -401,7 +401,6 @@ Public Class CTAddin
         End Function
 
         Public Function Remove(app As SldWorks, swCmdMgr As CommandManager, ctCmdMgr As CTCommandMgr, Optional ByRef err As String = Nothing) As Boolean
-            Remove = False
             Dim commandGroupFound As Boolean = False
 
             ' Every group is tried even after a failure; err keeps only the name of the last

@@ -638,10 +638,9 @@ Public Class CTDrawing
         ' CHECK IF ORIENTATION NAME IS *STRING OTHERWISE ANALYSE ORIENTATION
         Dim orientation As String = view.GetOrientationName
 
-        ' Parsed as (orientation = String.Empty) = False, so this is a not-empty test. VB treats
-        ' Nothing as equal to String.Empty, so a view with no orientation name falls through to
-        ' the vector analysis.
-        If orientation = String.Empty = False Then
+        ' VB treats Nothing as equal to String.Empty, so a view with no orientation name falls
+        ' through to the vector analysis.
+        If orientation <> String.Empty Then
 
             For Each orientationValue In [Enum].GetValues(GetType(ViewOrientation))
 
